@@ -10,8 +10,8 @@ Imports System.Windows.Forms
 
 Module mdlIniFile
 
-    Private Declare Ansi Function GetPrivateProfileStringA Lib "kernel32.dll" (ByRef lpAppName As String, ByRef lpKeyName As String, ByRef lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByRef lpFileName As String) As Integer
-    Private Declare Ansi Function WritePrivateProfileStringA Lib "kernel32.dll" (ByRef lpSection As String, ByRef lpSetting As String, ByRef lpValue As String, ByRef lpFileName As String) As Integer
+    Private Declare Ansi Function GetPrivateProfileStringA Lib "kernel32.dll" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Private Declare Ansi Function WritePrivateProfileStringA Lib "kernel32.dll" (ByVal lpSection As String, ByVal lpSetting As String, ByVal lpValue As String, ByVal lpFileName As String) As Integer
 
     ''' <summary>
     ''' Rebuilds AppSettings.Sensors from the grid as it writes, so the list changes even when only

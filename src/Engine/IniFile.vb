@@ -1,0 +1,7 @@
+Namespace Engine
+
+    Public Class IniFile
+
+    End Class
+
+End Namespace
