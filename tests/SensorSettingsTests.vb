@@ -60,18 +60,6 @@ Public Class SensorSettingsTests
     End Sub
 
     <Fact>
-    Public Sub SettingIsReplacedOrAddedInItsSectionAndReadBack()
-        Dim IniFile As String = AppSettings.FolderAlleUserSettings & "test.ini"
-        SettingsFileWrite("Port", "Name", "COM1", False, IniFile)
-        SettingsFileWrite("Other", "Name", "x", False, IniFile)
-        SettingsFileWrite("Port", "Name", "COM3", False, IniFile)
-
-        Assert.Equal({"[Port]", "Name=COM3", "[Other]", "Name=x"}, File.ReadAllLines(IniFile))
-        Assert.Equal("COM3", SettingsFileRead("Port", "Name", "", IniFile))
-        Assert.Equal("fehlt", SettingsFileRead("Port", "Baud", "fehlt", IniFile))
-    End Sub
-
-    <Fact>
     Public Sub SensorThatAnswersOverItsPortLoadsConnected()
         File.WriteAllText(SettingsFilePath(), "<ApplicationSettings><Setting><Counter>3</Counter>" &
             "<Sensor0><Port>/tmp/BelveTia-COM1</Port><Index>1</Index></Sensor0>" &
@@ -81,14 +69,14 @@ Public Class SensorSettingsTests
         Assert.Equal({True, False, False}, GetSensorSettingsFromXMLFile().Select(Function(Sensor) Sensor.Connected))
     End Sub
 
-    <Fact>
-    Public Sub OldIniFileSettingIsWrittenAndReadBack()
-        Dim IniFile As String = AppSettings.FolderAlleUserSettings & "old.ini"
+    <Theory, InlineData(False), InlineData(True)>
+    Public Sub SettingIsReplacedOrAddedInItsSectionAndReadBack(WriteOldIniFile As Boolean)
+        Dim IniFile As String = AppSettings.FolderAlleUserSettings & "test.ini"
         Assert.Equal("fehlt", SettingsFileRead("Port", "Name", "fehlt", IniFile))
 
-        SettingsFileWrite("Port", "Name", "COM1", True, IniFile)
-        SettingsFileWrite("Other", "Name", "x", True, IniFile)
-        SettingsFileWrite("Port", "Name", "COM3", True, IniFile)
+        SettingsFileWrite("Port", "Name", "COM1", WriteOldIniFile, IniFile)
+        SettingsFileWrite("Other", "Name", "x", WriteOldIniFile, IniFile)
+        SettingsFileWrite("Port", "Name", "COM3", WriteOldIniFile, IniFile)
 
         Assert.Equal({"[Port]", "Name=COM3", "[Other]", "Name=x"}, File.ReadAllLines(IniFile))
         Assert.Equal("COM3", SettingsFileRead("Port", "Name", "", IniFile))
