@@ -32,7 +32,7 @@ Module mdlIniFile
                 If DirectoryPermissions = True Then
 
                     ' The file is recreated on each save, so any node not written below is lost.
-                    Dim Writer As New XmlTextWriter(IniFile, System.Text.Encoding.UTF8)
+                    Using Writer As New XmlTextWriter(IniFile, System.Text.Encoding.UTF8)
                     With Writer
 
                         .Formatting = Formatting.Indented
@@ -129,6 +129,7 @@ Module mdlIniFile
                         .Close()
 
                     End With
+                    End Using
 
                     Return True
 
@@ -138,7 +139,7 @@ Module mdlIniFile
 
         Catch ex As Exception
 
-            SavedSensorSettings() 'again, recursive
+            DebugdateiSchreibenUndSchliessen(ex.StackTrace)
 
         End Try
 
@@ -433,13 +434,13 @@ Module mdlIniFile
     End Sub
 
     ''' <summary>
-    ''' INI calls without a file name use this same XML file path.
+    ''' INI calls without a file name use this INI file beside the XML file.
     ''' </summary>
     Public Function SettingsFilePath() As String
 
         Try
 
-            Return AppSettings.FolderAlleUserSettings & My.Application.Info.AssemblyName & ".xml"
+            Return AppSettings.FolderAlleUserSettings & My.Application.Info.AssemblyName & ".ini"
 
         Catch ex As Exception
 

@@ -15,6 +15,10 @@ Public Class SensorSettingsTests
         Return BelveTia.My.MyProject.Forms.FrmHaupt
     End Function
 
+    Private Function XmlFile() As String
+        Return Path.ChangeExtension(SettingsFilePath(), "xml")
+    End Function
+
     Private Function RowTexts(Row As Windows.Forms.DataGridViewRow) As String()
         Return Row.Cells.Cast(Of Windows.Forms.DataGridViewCell).Select(Function(Cell) CStr(Cell.Value)).ToArray()
     End Function
@@ -24,10 +28,15 @@ Public Class SensorSettingsTests
         Dim Form As FrmHaupt = StartForm()
         Form.CbxSensorsCounter.SelectedItem = 2
         Form.DGVPortsSettings.Rows(0).SetValues("/dev/ttyS9", "1", Language_Strings_For_Menu(90))
+        SettingsFileWrite("Port", "Name", "COM1", False)
+        Form.DGVMeasurementData.Rows.RemoveAt(1)
+        Assert.False(SavedSensorSettings())
 
+        Form.DGVMeasurementData.Rows.Add()
         Assert.True(SavedSensorSettings())
+        Assert.Equal("COM1", SettingsFileRead("Port", "Name"))
         Dim Xml As New Xml.XmlDocument
-        Xml.Load(SettingsFilePath())
+        Xml.Load(XmlFile())
         Assert.Equal("-1", Xml.SelectSingleNode("//Sensor1/Port").InnerText)
         Assert.Equal("89", Xml.SelectSingleNode("//Sensor1/ValueType").InnerText)
 
@@ -41,7 +50,7 @@ Public Class SensorSettingsTests
     <Fact>
     Public Sub LoaderFallsBackForMissingNodes()
         AppSettings.ConnectedDevicesCounter = 3
-        File.WriteAllText(SettingsFilePath(), "<ApplicationSettings><Setting><Counter>1</Counter><Sensor0><Port>-1</Port><Index>2</Index></Sensor0></Setting></ApplicationSettings>")
+        File.WriteAllText(XmlFile(), "<ApplicationSettings><Setting><Counter>1</Counter><Sensor0><Port>-1</Port><Index>2</Index></Sensor0></Setting></ApplicationSettings>")
 
         Dim Sensors As List(Of Sensor_) = GetSensorSettingsFromXMLFile()
 
@@ -55,13 +64,13 @@ Public Class SensorSettingsTests
     Public Sub EmptyCounterOrMissingFileLoadsNoSensor()
         Assert.Empty(GetSensorSettingsFromXMLFile())
 
-        File.WriteAllText(SettingsFilePath(), "<ApplicationSettings><Setting><Counter></Counter><Sensor0><Port>-1</Port><Index>2</Index></Sensor0></Setting></ApplicationSettings>")
+        File.WriteAllText(XmlFile(), "<ApplicationSettings><Setting><Counter></Counter><Sensor0><Port>-1</Port><Index>2</Index></Sensor0></Setting></ApplicationSettings>")
         Assert.Empty(GetSensorSettingsFromXMLFile())
     End Sub
 
     <Fact>
     Public Sub SensorThatAnswersOverItsPortLoadsConnected()
-        File.WriteAllText(SettingsFilePath(), "<ApplicationSettings><Setting><Counter>3</Counter>" &
+        File.WriteAllText(XmlFile(), "<ApplicationSettings><Setting><Counter>3</Counter>" &
             "<Sensor0><Port>/tmp/BelveTia-COM1</Port><Index>1</Index></Sensor0>" &
             "<Sensor1><Port>/tmp/BelveTia-COM1</Port><Index>3</Index></Sensor1>" &
             "<Sensor2><Port>/tmp/BelveTia-none</Port><Index>1</Index></Sensor2></Setting></ApplicationSettings>")
