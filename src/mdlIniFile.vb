@@ -177,8 +177,6 @@ Module mdlIniFile
 
         Try
 
-            Dim IniFiles As New Engine.IniFile
-
             With AppSettings
 
                 Dim IniFile As String = AppSettings.FolderAlleUserSettings & My.Application.Info.AssemblyName & ".xml"

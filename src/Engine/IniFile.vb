@@ -1,7 +1,0 @@
-Namespace Engine
-
-    Public Class IniFile
-
-    End Class
-
-End Namespace
