@@ -24,15 +24,15 @@ Module mdlIniFile
 
             With AppSettings
 
-                Dim IniFile As String = AppSettings.FolderAlleUserSettings & My.Application.Info.AssemblyName & ".xml"
-                Dim UserAccess As New Engine.UserAccessRights(IniFile)
+                Dim XMLFile As String = AppSettings.FolderAlleUserSettings & My.Application.Info.AssemblyName & ".xml"
+                Dim UserAccess As New Engine.UserAccessRights(XMLFile)
 
-                Dim DirectoryPermissions As Boolean = UserAccess.DirectoryPermissionsExist(AppSettings.FolderAlleUserSettings, IniFile, "FileWrite")
+                Dim DirectoryPermissions As Boolean = UserAccess.DirectoryPermissionsExist(AppSettings.FolderAlleUserSettings, XMLFile, "FileWrite")
 
                 If DirectoryPermissions = True Then
 
                     ' The file is recreated on each save, so any node not written below is lost.
-                    Using Writer As New XmlTextWriter(IniFile, System.Text.Encoding.UTF8)
+                    Using Writer As New XmlTextWriter(XMLFile, System.Text.Encoding.UTF8)
                     With Writer
 
                         .Formatting = Formatting.Indented
@@ -179,19 +179,19 @@ Module mdlIniFile
 
             With AppSettings
 
-                Dim IniFile As String = AppSettings.FolderAlleUserSettings & My.Application.Info.AssemblyName & ".xml"
+                Dim XMLFile As String = AppSettings.FolderAlleUserSettings & My.Application.Info.AssemblyName & ".xml"
 
-                If IO.File.Exists(IniFile) Then
+                If IO.File.Exists(XMLFile) Then
 
-                    Dim UserAccess As New Engine.UserAccessRights(IniFile)
+                    Dim UserAccess As New Engine.UserAccessRights(XMLFile)
 
-                    Dim DirectoryPermissions As Boolean = UserAccess.DirectoryPermissionsExist(AppSettings.FolderAlleUserSettings, IniFile, "FileRead")
+                    Dim DirectoryPermissions As Boolean = UserAccess.DirectoryPermissionsExist(AppSettings.FolderAlleUserSettings, XMLFile, "FileRead")
 
                     If DirectoryPermissions = True Then
 
                         AppSettings.Sensors = New List(Of Sensor_) 'anlegen
 
-                        If IO.File.Exists(IniFile) = True Then
+                        If IO.File.Exists(XMLFile) = True Then
 
                             Dim SensorData As Sensor_ = Nothing
                             Dim xmlDokument As New XmlDocument
@@ -199,7 +199,7 @@ Module mdlIniFile
 
                             Try
 
-                                xmlDokument.Load(IniFile)
+                                xmlDokument.Load(XMLFile)
 
                             Catch ex As Exception
 
@@ -378,14 +378,14 @@ Module mdlIniFile
 
                 Case False  '2 Alte Datei einlesen VB.NET(!)
 
-                    Dim sSection As New StringBuilder(256)
+                    Dim sValue As New StringBuilder(256)
                     Dim n As Integer = 0
 
                     ' n is the number of characters copied, without the terminator; values longer
                     ' than 255 characters are cut to fit the 256 buffer.
-                    n = GetPrivateProfileStringA(Section, Key, Default_Renamed, sSection, sSection.Capacity, IniFile)
+                    n = GetPrivateProfileStringA(Section, Key, Default_Renamed, sValue, sValue.Capacity, IniFile)
 
-                    Return Left(sSection.ToString(), n)
+                    Return Left(sValue.ToString(), n)
 
             End Select
 
