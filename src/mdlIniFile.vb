@@ -211,7 +211,7 @@ Module mdlIniFile
 
                                 ' A missing node makes SelectSingleNode return Nothing, and
                                 ' .InnerText then throws, so this falls back to 10.
-                                AppSettings.ConnectedDevicesCounter = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/ConnectedDevicesCounter").InnerText.ToString
+                                AppSettings.ConnectedDevicesCounter = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/ConnectedDevicesCounter").InnerText
 
                             Catch ex As Exception
 
@@ -222,7 +222,7 @@ Module mdlIniFile
 
                             ' Without a Counter node this throws into the outer Catch, leaving
                             ' AppSettings.Sensors empty.
-                            XMLValue = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Counter").InnerText.ToString
+                            XMLValue = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Counter").InnerText
 
                             Select Case XMLValue
 
@@ -239,13 +239,13 @@ Module mdlIniFile
                                 SensorData = Nothing
                                 ' Number comes from the position, not from the stored Number node.
                                 SensorData.Number = i + 1
-                                SensorData.Port = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Sensor" & i & "/Port").InnerText.ToString
-                                SensorData.Index = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Sensor" & i & "/Index").InnerText.ToString
+                                SensorData.Port = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Sensor" & i & "/Port").InnerText
+                                SensorData.Index = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Sensor" & i & "/Index").InnerText
 
                                 Try
                                     'keine Prüfung weiterer vorhanden, das kommt vor, wenn die LRN File alt sind!
 
-                                    SensorData.ValueType = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Sensor" & i & "/ValueType").InnerText.ToString
+                                    SensorData.ValueType = xmlDokument.SelectSingleNode("/ApplicationSettings/Setting/Sensor" & i & "/ValueType").InnerText
 
                                 Catch ex As Exception
 
@@ -303,7 +303,7 @@ Module mdlIniFile
                 .Handshake = My.Settings.Handshake
                 .FunctionString = CreateFunctionString("Get measurement value", SensorData.Index)
                 .ReadTimeout = 1000
-                .WriteTimeout = -1
+                .WriteTimeout = IO.Ports.SerialPort.InfiniteTimeout
                 .StringIfNoValuesRecived = AppSettings.StringIfNoValuesRecived
             End With
 
@@ -325,10 +325,9 @@ Module mdlIniFile
                     'Fehler werten!
                     'Hier nur prüfen, ob ein Gerät angeschlossen ist und antwortet!
 
-                    Dim TestingValue As String = RecivedValue
                     ' The check is case sensitive; any reply containing "ERR" counts as not
                     ' connected.
-                    Dim ContainsERR As Boolean = TestingValue.Contains("ERR")
+                    Dim ContainsERR As Boolean = RecivedValue.Contains("ERR")
 
                     Select Case ContainsERR
 
